@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+Imports System.Web
+
+Partial Class _masterpage
+End Class
