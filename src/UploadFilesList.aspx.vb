@@ -1,4 +1,4 @@
-Partial Class UploadFileslist
+Partial Public Class UploadFileslist
     Inherits AspNetMaker9_Travel_System_Centralized
 
     '

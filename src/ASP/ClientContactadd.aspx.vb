@@ -6,7 +6,7 @@ Namespace Global.ASP
 
     <System.Runtime.CompilerServices.CompilerGlobalScope()>
     Public Class ClientContactadd
-        Inherits Global.ClientContactadd
+        Inherits Global.ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.ClientContactadd
 
         Private Shared __initialized As Boolean
         Private Shared __stringResource As Object

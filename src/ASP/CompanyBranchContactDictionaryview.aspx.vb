@@ -5,7 +5,7 @@ Imports System.Web.UI
 Namespace Global.ASP
 <System.Runtime.CompilerServices.CompilerGlobalScope()>
 Public Class CompanyBranchContactDictionaryview
-    Inherits Global.CompanyBranchContactDictionaryview
+    Inherits Global.ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.CompanyBranchContactDictionaryview
 
     Private Shared __initialized As Boolean
     Private Shared __stringResource As Object

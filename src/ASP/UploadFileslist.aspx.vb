@@ -3,7 +3,7 @@ Namespace Global.ASP
 
     <System.Runtime.CompilerServices.CompilerGlobalScopeAttribute()> _
     Public Class UploadFileslist
-        Inherits Global.UploadFileslist
+        Inherits Global.ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.UploadFileslist
 
         Private Shared __initialized As Boolean
 

@@ -4,7 +4,7 @@ Imports System.Web.UI
 
 Namespace Global.ASP
     Public Class _login
-        Inherits Global._login
+        Inherits Global.ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED._login
 
         Private Shared initialized As Boolean
 

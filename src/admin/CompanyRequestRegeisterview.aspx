@@ -1,4 +1,4 @@
-<%@ Page Language="vb" ValidateRequest="false" AutoEventWireup="false" CodeFile="CompanyRequestRegeisterview.aspx.vb" Inherits="CompanyRequestRegeisterview" MasterPageFile="masterpage.master" %>
+<%@ Page Language="vb" ValidateRequest="false" AutoEventWireup="false" Inherits="ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.CompanyRequestRegeisterview" MasterPageFile="masterpage.master" %>
 
 <asp:Content ContentPlaceHolderID="Content" Runat="Server">
 <% If ew_Empty(CompanyRequestRegeister.Export) Then %>

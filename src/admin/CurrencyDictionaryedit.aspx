@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="true" CodeFile="CurrencyDictionaryedit.aspx.vb" Inherits="CurrencyDictionaryedit" ClassName="CurrencyDictionaryedit" MasterPageFile="masterpage.master" CodePage="65001" %>
+<%@ Page Language="VB" AutoEventWireup="true" Inherits="ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.CurrencyDictionaryedit" ClassName="CurrencyDictionaryedit" MasterPageFile="masterpage.master" CodePage="65001" %>
 <%@ Import Namespace="AspNetMaker9_Travel_System_Centralized" %>
 <asp:Content ID="EWContent" ContentPlaceHolderID="Content" Runat="Server">
 <!-- Begin Main Content -->

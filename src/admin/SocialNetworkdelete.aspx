@@ -1,4 +1,4 @@
-<%@ Page Language="VB" MasterPageFile="masterpage.master" CodeFile="SocialNetworkdelete.aspx.vb" Inherits="SocialNetworkdelete" CodePage="65001" %>
+<%@ Page Language="VB" MasterPageFile="masterpage.master" Inherits="ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.SocialNetworkdelete" CodePage="65001" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="Content" Runat="Server">
 <script type="text/javascript">
 <!--
