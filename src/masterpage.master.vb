@@ -6,7 +6,7 @@ Imports System.Web.UI.WebControls
 Imports ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.Security
 Imports ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.crFunctions
 
-Partial Class _masterpage
+Partial Public Class _masterpage
     Inherits System.Web.UI.MasterPage
  
 End Class

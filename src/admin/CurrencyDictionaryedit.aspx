@@ -14,10 +14,9 @@ var EW_PAGE_ID = CurrencyDictionary_edit.PageID; // For backward compatibility
 
 // Form object
 var fCurrencyDictionaryedit = new ew_Form("fCurrencyDictionaryedit");
-fCurrencyDictionaryedit.PreSaveFunc = CurrencyDictionaryedit_PreSaveFunc;
 
 // Validate form
-fCurrencyDictionaryedit.Validate = function()
+fCurrencyDictionaryedit.Validate = function(fobj)
 {
 	var elm, felm, uelm;
 	if (this.PreSaveFunc && !this.PreSaveFunc()) return false;
@@ -59,7 +58,7 @@ EW_UseJavaScript = true; // DO NOT CHANGE, NEEDED FOR CALENDAR
 <p class="aspnetmaker"><a href="<%= CurrencyDictionary.ReturnUrl %>"><%= Language.Phrase("GoBack") %></a></p>
 <% CurrencyDictionary_edit.ShowPageHeader() %>
 <% CurrencyDictionary_edit.ShowMessage() %>
-<form name="fCurrencyDictionaryedit" id="fCurrencyDictionaryedit" action="<%= ew_CurrentPage %>" method="post" onsubmit="return fCurrencyDictionaryedit.Validate()">
+<form name="fCurrencyDictionaryedit" id="fCurrencyDictionaryedit" action="<%= ew_CurrentPage %>" method="post" onsubmit="return fCurrencyDictionaryedit.Validate(this)">
 <p>
 <input type="hidden" name="t" id="t" value="CurrencyDictionary" />
 <input type="hidden" name="a_edit" id="a_edit" value="U" />
