@@ -111,3 +111,32 @@ Public Class Db
         End Using
     End Function
 End Class
+
+' A request context for rule tests that call the framework directly (no server)
+Public Class Web
+    Public Shared ReadOnly SrcPath As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src"))
+
+    ' Sets HttpContext.Current to a GET of admin/<page>?<query> with an empty session
+    Public Shared Function NewContext(Optional ByVal page As String = "default.aspx", Optional ByVal query As String = "") As HttpContext
+        AppDomain.CurrentDomain.SetData(".appPath", SrcPath & Path.DirectorySeparatorChar)
+        Dim ctx As New HttpContext(New HttpRequest(page, "http://127.0.0.1/admin/" & page, query), New HttpResponse(New StringWriter()))
+        SessionState.SessionStateUtility.AddHttpSessionStateToContext(ctx, New SessionState.HttpSessionStateContainer("test",
+            New SessionState.SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True,
+            HttpCookieMode.UseCookies, SessionState.SessionStateMode.InProc, False))
+        HttpContext.Current = ctx
+        Return ctx
+    End Function
+
+    ' A page object on a new base page, as the pages create theirs
+    Public Shared Function NewPageObject(Optional ByVal page As String = "default.aspx", Optional ByVal query As String = "") As AspNetMaker9_Travel_System_Centralized.AspNetMakerPage
+        HttpContext.Current = Nothing ' the connection reads its settings outside a request (from App.config)
+        Dim cn As New AspNetMaker9_Travel_System_Centralized.cConnection()
+        NewContext(page, query)
+        Dim p As New AspNetMaker9_Travel_System_Centralized.AspNetMakerPage()
+        ' The base page without its Page constructor, which needs the hosted web configuration
+        p.m_ParentPage = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(AspNetMaker9_Travel_System_Centralized)), AspNetMaker9_Travel_System_Centralized)
+        p.Language = New AspNetMaker9_Travel_System_Centralized.cLanguage(p)
+        p.Conn = cn
+        Return p
+    End Function
+End Class
