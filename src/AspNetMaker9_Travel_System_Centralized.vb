@@ -164,12 +164,12 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
 
     ' Query string value
     Public Shared Function ew_Get(ByVal name As String) As String
-        Return Convert.ToString(HttpContext.Current.Request.QueryString(name))
+        Return If(HttpContext.Current.Request.QueryString(name), "")
     End Function
 
     ' Form value
     Public Shared Function ew_Post(ByVal name As String) As String
-        Return Convert.ToString(HttpContext.Current.Request.Form(name))
+        Return If(HttpContext.Current.Request.Form(name), "")
     End Function
 
     ' Physical path of a path relative to the site root
@@ -363,7 +363,6 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
         Public m_Table As cTable
         Public CurrentTable As cTable
         Public ObjForm As cFormObj
-        Public sLookupTblFilter As String ' Working variable (lookup table filter)
 
         Public ReadOnly Property ParentPage() As AspNetMaker9_Travel_System_Centralized
             Get

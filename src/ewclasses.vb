@@ -68,9 +68,9 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
             TempReader = Nothing
         End Sub
 
-        ' Current row as name -> value
+        ' Current row as name -> value (Nothing when the reader has no row)
         Public Function GetRow(ByVal dr As SqlDataReader) As OrderedDictionary
-            If dr Is Nothing OrElse dr.IsClosed Then Return Nothing
+            If dr Is Nothing OrElse dr.IsClosed OrElse Not dr.HasRows Then Return Nothing
             Dim row As New OrderedDictionary
             For i As Integer = 0 To dr.FieldCount - 1
                 row(dr.GetName(i)) = dr(i)

@@ -153,9 +153,9 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
         ' Key filter: a non-numeric key matches nothing
         Public ReadOnly Property KeyFilter() As String
             Get
-                Dim v As Object = m_KeyField.CurrentValue
-                If Not IsNumeric(v) Then Return "0=1"
-                Return "[" & m_KeyField.FldName & "] = " & Convert.ToString(CDec(v), CultureInfo.InvariantCulture)
+                Dim d As Decimal
+                If Not Decimal.TryParse(Convert.ToString(m_KeyField.CurrentValue), NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return "0=1"
+                Return "[" & m_KeyField.FldName & "] = " & d.ToString(CultureInfo.InvariantCulture)
             End Get
         End Property
 

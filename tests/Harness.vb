@@ -116,6 +116,15 @@ End Class
 Public Class Web
     Public Shared ReadOnly SrcPath As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src"))
 
+    ' System.Web, once started, swaps in its own configuration system, after which ConfigurationManager
+    ' no longer reads App.config (the connection's settings): start it, then put App.config's back
+    Shared Sub New()
+        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(HttpRuntime).TypeHandle)
+        Dim cm As Type = GetType(Global.System.Configuration.ConfigurationManager)
+        cm.GetMethod("ChangeConfigurationSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing,
+            {Activator.CreateInstance(cm.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True)})
+    End Sub
+
     ' Sets HttpContext.Current to a GET of admin/<page>?<query> with an empty session
     Public Shared Function NewContext(Optional ByVal page As String = "default.aspx", Optional ByVal query As String = "") As HttpContext
         AppDomain.CurrentDomain.SetData(".appPath", SrcPath & Path.DirectorySeparatorChar)
