@@ -1,15 +1,6 @@
 ' Job: add a client contact (admin/ClientContactadd.aspx)
 Public Class ClientContactAddTests
 
-    ' A logged-in session of a new user of its own level with perm on table (and a parent user)
-    Friend Shared Function UserWith(ByVal table As String, ByVal perm As Integer, Optional ByVal parent As Object = Nothing) As Browser
-        Dim level As Integer = New Random().Next(1000000, 9999999)
-        Dim name As String = "cc" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Db.Exec("INSERT INTO [dbo].[UserLevelPermissions] VALUES (@p0, @p1, @p2)", level, table, perm)
-        Db.Exec("INSERT INTO [dbo].[Users] ([UserName], [Password], [UserLevel], [ParentUserID]) VALUES (@p0, 'pw', @p1, @p2)", name, level, parent)
-        Return New Browser().Login(name, "pw")
-    End Function
-
     ' New application, client and contact type rows named tag & "App"/"Client"/"Type"; their IDs
     Private Shared Function Lookups(ByVal tag As String) As String()
         Return {Db.Exec("INSERT INTO [dbo].[Application] ([ApplicationName]) VALUES (@p0)", tag & "App"),
@@ -34,11 +25,11 @@ Public Class ClientContactAddTests
         Dim tag As String = "cc" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim ids As String() = Lookups(tag)
         Assert.EndsWith("/login.aspx", New Browser().Request("ClientContactadd.aspx").Location)
-        Assert.EndsWith("/ClientContactlist.aspx", UserWith("ClientContact", 40).Request("ClientContactadd.aspx", Form(ids, tag, "1")).Location)
+        Assert.EndsWith("/ClientContactlist.aspx", Browser.UserWith("ClientContact", 40).Request("ClientContactadd.aspx", Form(ids, tag, "1")).Location)
         Assert.Equal(0, Count(tag))
 
         Dim parent As Integer = New Random().Next(100000, 999999)
-        Dim b As Browser = UserWith("ClientContact", 1, parent).Open("ClientContactadd.aspx")
+        Dim b As Browser = Browser.UserWith("ClientContact", 1, parent).Open("ClientContactadd.aspx")
         For i As Integer = 0 To 2
             Assert.Matches("<select id=""x_" & Selects(i) & """ name=""x_" & Selects(i) & """>\s*<option value="""" selected=""selected"">\s*Please select\s*</option>", b.Body)
             Assert.Matches("<option value=""" & ids(i) & """>\s*" & tag & Names(i) & "\s*</option>", b.Body)
@@ -57,7 +48,7 @@ Public Class ClientContactAddTests
     Public Sub InvalidPostsInsertNothingAndShowEveryMessageWithThePostedValues()
         Dim tag As String = "cc" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim ids As String() = Lookups(tag)
-        Dim b As Browser = UserWith("ClientContact", 1)
+        Dim b As Browser = Browser.UserWith("ClientContact", 1)
         b.Request("ClientContactadd.aspx", Form({"", ids(1), ids(2)}, tag & " ""q""", "1x"))
         Assert.Equal(200, b.Status)
         Assert.Contains("<p class=""ewErrorMessage"">Please enter required field - Registered From Application<br />Incorrect integer - Sort</p>", b.Body)
@@ -77,7 +68,7 @@ Public Class ClientContactAddTests
         Dim tag As String = "cc" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim ids As String() = Lookups(tag)
         Dim id As Integer = Db.Exec("INSERT INTO [dbo].[ClientContact] ([RegisteredFromApplicationID], [ClientID], [ClientContactTypeID], [Contact], [IsActive], [Sort]) VALUES (@p0, @p1, @p2, @p3, 1, 9)", ids(0), ids(1), ids(2), tag)
-        Dim b As Browser = UserWith("ClientContact", 1).Open("ClientContactadd.aspx?ClientContactID=" & id)
+        Dim b As Browser = Browser.UserWith("ClientContact", 1).Open("ClientContactadd.aspx?ClientContactID=" & id)
         For i As Integer = 0 To 2
             Assert.Matches("<option value=""" & ids(i) & """ selected=""selected"">\s*" & tag & Names(i), b.Body)
         Next

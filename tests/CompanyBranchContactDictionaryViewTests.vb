@@ -35,7 +35,7 @@ Public Class CompanyBranchContactDictionaryViewTests
 
         ' View and edit only: the edit link alone; without view: sent to the list
         Dim level As Integer
-        Dim u As Browser = SocialNetworkDeleteTests.UserWith("CompanyBranchContactDictionary", 36, level)
+        Dim u As Browser = Browser.UserWith("CompanyBranchContactDictionary", 36, Nothing, level)
         Assert.Contains("edit.aspx?DictionaryID=" & id, u.Request(url & id).Body)
         Assert.DoesNotContain(pg & "add.aspx", u.Body)
         Assert.DoesNotContain(pg & "delete.aspx", u.Body)

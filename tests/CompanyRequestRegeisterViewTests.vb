@@ -35,7 +35,7 @@ Public Class CompanyRequestRegeisterViewTests
 
         ' View and add only: the add link alone; without view: sent to the list
         Dim level As Integer
-        Dim u As Browser = SocialNetworkDeleteTests.UserWith(pg, 33, level)
+        Dim u As Browser = Browser.UserWith(pg, 33, Nothing, level)
         Assert.Contains(pg & "add.aspx", u.Request(url & id).Body)
         Assert.DoesNotContain(pg & "edit.aspx", u.Body)
         Assert.DoesNotContain(pg & "delete.aspx", u.Body)

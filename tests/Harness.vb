@@ -59,6 +59,15 @@ Public Class Browser
         Return Me
     End Function
 
+    ' A logged-in session of a new user of its own level (returned in level) with perm on table, and a parent user
+    Public Shared Function UserWith(ByVal table As String, ByVal perm As Integer, Optional ByVal parent As Object = Nothing, Optional ByRef level As Integer = 0) As Browser
+        level = New Random().Next(1000000, 9999999)
+        Dim name As String = "u" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Db.Exec("INSERT INTO [dbo].[UserLevelPermissions] VALUES (@p0, @p1, @p2)", level, table, perm)
+        Db.Exec("INSERT INTO [dbo].[Users] ([UserName], [Password], [UserLevel], [ParentUserID]) VALUES (@p0, 'pw', @p1, @p2)", name, level, parent)
+        Return New Browser().Login(name, "pw")
+    End Function
+
     Public Function Login(ByVal user As String, ByVal pwd As String, Optional ByVal rememberme As String = "") As Browser
         Return Open("login.aspx", New String(,) {{"username", user}, {"password", pwd}, {"rememberme", rememberme}, {"submit", "Login"}})
     End Function

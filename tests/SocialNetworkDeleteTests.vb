@@ -8,15 +8,6 @@ Imports ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.AspNetMaker9_Travel_System_Central
 ' Job: delete social network records (admin/SocialNetworkdelete.aspx)
 Public Class SocialNetworkDeleteTests
 
-    ' A session of a new user whose own level (returned in level) has perm on table
-    Friend Shared Function UserWith(ByVal table As String, ByVal perm As Integer, Optional ByRef level As Integer = 0) As Browser
-        level = New Random().Next(100000, 999999)
-        Dim name As String = "hw" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Db.Exec("INSERT INTO [dbo].[UserLevelPermissions] VALUES (@p0, @p1, @p2)", level, table, perm)
-        Db.Exec("INSERT INTO [dbo].[Users] ([UserName], [Password], [UserLevel]) VALUES (@p0, 'pw', @p1)", name, level)
-        Return New Browser().Request("login.aspx", New String(,) {{"username", name}, {"password", "pw"}, {"rememberme", ""}})
-    End Function
-
     <Fact>
     Public Sub DeleteShowsTheRowThenRemovesThePostedRowsAndTheirIcons()
         Dim tag As String = "sn" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -33,7 +24,7 @@ Public Class SocialNetworkDeleteTests
 
         ' Not logged in: login page; no delete permission: the list, and nothing is deleted
         Assert.EndsWith("/login.aspx", New Browser().Request("SocialNetworkdelete.aspx?SocialNetworkID=" & a).Location)
-        Dim u As Browser = UserWith("SocialNetwork", 40)
+        Dim u As Browser = Browser.UserWith("SocialNetwork", 40)
         Assert.EndsWith("/SocialNetworklist.aspx", u.Request("SocialNetworkdelete.aspx?SocialNetworkID=" & a).Location)
         Assert.EndsWith("/SocialNetworklist.aspx", u.Request("SocialNetworkdelete.aspx", form).Location)
         Assert.Equal(tag & "A," & tag & "B," & tag & "C", names())
