@@ -58,7 +58,7 @@ EW_UseJavaScript = true; // DO NOT CHANGE, NEEDED FOR CALENDAR
 <p class="aspnetmaker"><a href="<%= CurrencyDictionary.ReturnUrl %>"><%= Language.Phrase("GoBack") %></a></p>
 <% CurrencyDictionary_edit.ShowPageHeader() %>
 <% CurrencyDictionary_edit.ShowMessage() %>
-<form name="fCurrencyDictionaryedit" id="fCurrencyDictionaryedit" action="<%= ew_CurrentPage %>" method="post" onsubmit="return fCurrencyDictionaryedit.Validate(this)">
+<form name="fCurrencyDictionaryedit" id="fCurrencyDictionaryedit" action="<%= ew_CurrentPage %>" method="post" onsubmit="return window.fCurrencyDictionaryedit.Validate(this)">
 <p>
 <input type="hidden" name="t" id="t" value="CurrencyDictionary" />
 <input type="hidden" name="a_edit" id="a_edit" value="U" />
