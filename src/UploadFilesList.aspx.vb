@@ -49,7 +49,7 @@ Partial Public Class UploadFileslist
         Dim alwrk As ArrayList
         Dim odwrk As System.Collections.Specialized.OrderedDictionary
         Dim armultiwrk() As String
-        Private sLookupTblFilter As String
+        Dim sLookupTblFilter As String
 
         Public AddUrl As String = ""
         Public EditUrl As String = ""
