@@ -147,14 +147,12 @@ Public Class Web
 
     ' A page object on a new base page, as the pages create theirs
     Public Shared Function NewPageObject(Optional ByVal page As String = "default.aspx", Optional ByVal query As String = "") As AspNetMaker9_Travel_System_Centralized.AspNetMakerPage
-        HttpContext.Current = Nothing ' the connection reads its settings outside a request (from App.config)
-        Dim cn As New AspNetMaker9_Travel_System_Centralized.cConnection()
         NewContext(page, query)
         Dim p As New AspNetMaker9_Travel_System_Centralized.AspNetMakerPage()
         ' The base page without its Page constructor, which needs the hosted web configuration
         p.m_ParentPage = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(AspNetMaker9_Travel_System_Centralized)), AspNetMaker9_Travel_System_Centralized)
         p.Language = New AspNetMaker9_Travel_System_Centralized.cLanguage(p)
-        p.Conn = cn
+        p.Conn = New AspNetMaker9_Travel_System_Centralized.cConnection()
         Return p
     End Function
 End Class
