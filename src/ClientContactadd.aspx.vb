@@ -489,8 +489,9 @@ Public Class ClientContactadd
                     LoadRowValues(rs)
                     LoadRow = True
                 End If
-            Catch
-                ' Any database error is treated the same as a missing row.
+            Catch ex As Exception
+                ' A database error returns False with its message as the failure message.
+                FailureMessage = ex.Message
                 LoadRow = False
             Finally
                 ' The temporary reader is closed whether the read succeeded, failed or threw.
@@ -548,9 +549,8 @@ Public Class ClientContactadd
             Else
                 OldRecordset = Nothing
             End If
-            ' Returns True whenever a key was found, even if no row matched it. The result is True
-            ' only when the key was present, and it is False when no key was stored.
-            Return bValidKey
+            ' False when no key was stored or no row matched it
+            Return False
         End Function
 
         ' Render row values based on field settings
@@ -905,7 +905,7 @@ Public Class ClientContactadd
                 ClientContact.ClientID.SetDbValue(RsNew, ClientContact.ClientID.CurrentValue, System.DBNull.Value, False)
                 ClientContact.ClientContactTypeID.SetDbValue(RsNew, ClientContact.ClientContactTypeID.CurrentValue, System.DBNull.Value, False)
                 ClientContact.Contact.SetDbValue(RsNew, ClientContact.Contact.CurrentValue, System.DBNull.Value, False)
-                ClientContact.IsActive.SetDbValue(RsNew, (ClientContact.IsActive.CurrentValue <> "" AndAlso Not IsDBNull(ClientContact.IsActive.CurrentValue)), System.DBNull.Value, False)
+                ClientContact.IsActive.SetDbValue(RsNew, ew_ConvertToBool(ClientContact.IsActive.CurrentValue), System.DBNull.Value, False)
                 ClientContact.Sort.SetDbValue(RsNew, ClientContact.Sort.CurrentValue, System.DBNull.Value, False)
                 ' CreateDate is always the server's current date and time at insert. A posted
                 ' x_CreateDate value is ignored here.

@@ -299,10 +299,11 @@ Public Class CompanyBranchContactDictionaryview
                 If Not dr.Read() Then Return False
                 LoadRowValues(dr) ' Load row values
                 Return True
-            Catch
+            Catch ex As Exception
                 If EW_DEBUG_ENABLED Then
                     Throw
                 Else
+                    FailureMessage = ex.Message
                     Return False
                 End If
             Finally

@@ -502,8 +502,8 @@ Partial Public Class CurrencyDictionaryedit
             sSql = CurrencyDictionary.SQL
 
             Try
-                ' The temporary reader is closed in Finally on every path. Any exception returns
-                ' False, the same result as "no record", so callers cannot tell the two apart.
+                ' The temporary reader is closed in Finally on every path. An exception returns
+                ' False with its message as the failure message.
                 dr = Conn.GetTempDataReader(sSql)
                 If Not dr.Read() Then
                     Return False
@@ -512,7 +512,8 @@ Partial Public Class CurrencyDictionaryedit
                 ' Load row values
                 LoadRowValues(dr)
                 Return True
-            Catch
+            Catch ex As Exception
+                FailureMessage = ex.Message
                 Return False
             Finally
                 Conn.CloseTempDataReader()

@@ -628,7 +628,8 @@ Public Class SocialNetworkdelete
                             Throw
                         Else
                             FailureMessage = ex.Message
-                            Return False
+                            bDeleteRows = False ' Roll back the rows already deleted
+                            Exit For
                         End If
                     End Try
                     If ew_NotEmpty(sKey) Then sKey &= ", "

@@ -878,7 +878,7 @@ Partial Public Class UploadFileslist
             Else
                 OldRecordset = Nothing
             End If
-            Return bValidKey
+            Return False
         End Function
 
         '

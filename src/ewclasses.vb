@@ -185,7 +185,8 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
         ' Validate user name and password against the Users table
         Public Function ValidateUser(ByVal usr As String, ByVal pwd As String, ByVal autologin As Boolean) As Boolean
             Dim row As OrderedDictionary = GetUser(usr)
-            If row Is Nothing OrElse Not ew_SameStr(row("Password"), pwd) Then Return False
+            ' Auto login passes the hash kept in the password cookie, not the password
+            If row Is Nothing OrElse Not ew_SameStr(If(autologin, PasswordHash(usr, row("Password")), row("Password")), pwd) Then Return False
             ew_Session(PREFIX) = "login"
             ew_Session(PREFIX & "_UserName") = row("UserName")
             SetUser(row)
@@ -195,7 +196,14 @@ Partial Public Class AspNetMaker9_Travel_System_Centralized
         ' Auto login from the cookies written by the login page
         Public Function AutoLogin() As Boolean
             If ew_Cookie("autologin") <> "autologin" OrElse Not ew_SameStr(ew_Cookie("checksum"), CRC32(MD5(KEY))) Then Return False
-            Return ValidateUser(cTEA.Decrypt(ew_Cookie("username"), KEY), cTEA.Decrypt(ew_Cookie("password"), KEY), True)
+            Return ValidateUser(cTEA.Decrypt(ew_Cookie("username"), KEY), ew_Cookie("password"), True)
+        End Function
+
+        ' One-way hash of a user's password for the auto login cookie
+        Public Shared Function PasswordHash(ByVal usr As String, ByVal pwd As String) As String
+            Using h As New System.Security.Cryptography.HMACSHA256(System.Text.Encoding.UTF8.GetBytes(KEY & usr))
+                Return BitConverter.ToString(h.ComputeHash(System.Text.Encoding.UTF8.GetBytes(Convert.ToString(pwd)))).Replace("-", "")
+            End Using
         End Function
 
         ' Last URL (to return to after login)

@@ -307,7 +307,7 @@ Partial Class _login
                 If sLoginType = "a" Then ' Auto login
                     ew_Cookie("autologin") = "autologin" ' Set up autologin cookies
                     ew_Cookie("username") = cTEA.Encrypt(sUsername, "YOUR_RANDOM_KEY") ' Set up user name cookies
-                    ew_Cookie("password") = cTEA.Encrypt(sPassword, "YOUR_RANDOM_KEY") ' Set up password cookies
+                    ew_Cookie("password") = cAdvancedSecurity.PasswordHash(sUsername, sPassword) ' Set up password cookies (a one-way hash, not the password)
                     ew_Cookie("checksum") = Convert.ToString(CRC32(MD5("YOUR_RANDOM_KEY")))
                 ElseIf sLoginType = "u" Then ' Remember user name
                     ew_Cookie("autologin") = "rememberusername" ' Set up remember user name cookies

@@ -42,6 +42,12 @@ Public Class ClientContactAddTests
         Assert.Equal({parent, ids(0), ids(1), ids(2), True, 5}, {r("CompanyID"), r("RegisteredFromApplicationID").ToString(), r("ClientID").ToString(), r("ClientContactTypeID").ToString(), r("IsActive"), r("Sort")})
         Assert.InRange(CDate(r("CreateDate")), DateTime.Now.AddMinutes(-2), DateTime.Now)
         Assert.Contains("Add succeeded", b.Open("ClientContactadd.aspx").Text)
+
+        ' The "No" option posts 0: an inactive contact
+        Dim f As String(,) = Form(ids, tag & "0", "1")
+        f(6, 1) = "0"
+        b.Request("ClientContactadd.aspx", f)
+        Assert.Equal(False, Db.Scalar("SELECT [IsActive] FROM [dbo].[ClientContact] WHERE [Contact] = @p0", tag & "0"))
     End Sub
 
     <Fact>

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Net
+Imports ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.AspNetMaker9_Travel_System_Centralized
 
 ' Job: log in (admin/login.aspx), and the cookies it leaves for the next session
 Public Class LoginTests
@@ -53,6 +54,9 @@ Public Class LoginTests
     Public Sub AutoLoginCookiesLogInANewSessionOnlyWithTheRightChecksum()
         Dim b As New Browser()
         b.Request("login.aspx", LoginForm(NewUser(), "pw1", "a"))
+        ' The password cookie does not give the password back
+        Dim pwd As String = b.Cookies.GetCookies(New Uri(Browser.SiteUrl))("password").Value
+        Assert.DoesNotContain("pw1", cTEA.Decrypt(pwd, "YOUR_RANDOM_KEY") & pwd)
         Assert.Equal(200, NewSession(b, "").Request("UploadFileslist.aspx").Status)
         Assert.Equal(302, NewSession(b, "1").Request("UploadFileslist.aspx").Status)
     End Sub
