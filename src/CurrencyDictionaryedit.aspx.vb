@@ -386,7 +386,7 @@ Partial Public Class CurrencyDictionaryedit
             End Select
 
             ' Render the record
-            CurrencyDictionary.RowType = 3 ' Render as Edit
+            CurrencyDictionary.RowType = EW_ROWTYPE_EDIT ' Render as Edit
             CurrencyDictionary.ResetAttrs()
             RenderRow()
         End Sub
@@ -555,7 +555,7 @@ Partial Public Class CurrencyDictionaryedit
             '  View  Row
             ' 
 
-            If CurrencyDictionary.RowType = 1 Then ' View row
+            If CurrencyDictionary.RowType = EW_ROWTYPE_VIEW Then ' View row
 
                 ' DictionaryID
                 CurrencyDictionary.DictionaryID.ViewValue = CurrencyDictionary.DictionaryID.CurrentValue
@@ -630,7 +630,7 @@ Partial Public Class CurrencyDictionaryedit
                 CurrencyDictionary.Date_Edit.LinkCustomAttributes = ""
                 CurrencyDictionary.Date_Edit.HrefValue = ""
                 CurrencyDictionary.Date_Edit.TooltipValue = ""
-            ElseIf CurrencyDictionary.RowType = 3 Then ' Edit row
+            ElseIf CurrencyDictionary.RowType = EW_ROWTYPE_EDIT Then ' Edit row
 
                 ' DictionaryID
                 CurrencyDictionary.DictionaryID.EditCustomAttributes = ""
@@ -691,16 +691,16 @@ Partial Public Class CurrencyDictionaryedit
                 ' Date_Edit
                 CurrencyDictionary.Date_Edit.HrefValue = ""
             End If
-            If CurrencyDictionary.RowType = 2 _
-                OrElse CurrencyDictionary.RowType = 3 _
-                OrElse CurrencyDictionary.RowType = 4 Then ' Add / Edit / Search row
+            If CurrencyDictionary.RowType = EW_ROWTYPE_ADD _
+                OrElse CurrencyDictionary.RowType = EW_ROWTYPE_EDIT _
+                OrElse CurrencyDictionary.RowType = EW_ROWTYPE_SEARCH Then ' Add / Edit / Search row
 
-                ' Field titles are prepared only for add, edit and search rows (types 2, 3 and 4).
+                ' Field titles are prepared only for add, edit and search rows.
                 CurrencyDictionary.SetupFieldTitles()
             End If
 
             ' Call Row Rendered event
-            If CurrencyDictionary.RowType <> 6 Then
+            If CurrencyDictionary.RowType <> EW_ROWTYPE_AGGREGATEINIT Then
                 CurrencyDictionary.Row_Rendered()
             End If
         End Sub

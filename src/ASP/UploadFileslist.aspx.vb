@@ -308,9 +308,9 @@ Namespace Global.ASP
                 ElseIf Not UploadFiles.AllowAddDeleteRow AndAlso UploadFiles_list.StopRec = 0 Then
                     UploadFiles_list.StopRec = UploadFiles.GridAddRowCount
                 End If
-                ' The row is rendered once with row type 6 before any data row. RowCnt restarts at
-                ' 0, so the first data row gets the anchor suffix _row_1.
-                UploadFiles.RowType = 6
+                ' The row is rendered once as an aggregate-init row before any data row. RowCnt
+                ' restarts at 0, so the first data row gets the anchor suffix _row_1.
+                UploadFiles.RowType = EW_ROWTYPE_AGGREGATEINIT
                 UploadFiles.ResetAttrs()
                 UploadFiles_list.RenderRow()
                 UploadFiles_list.RowCnt = 0
@@ -336,7 +336,7 @@ Namespace Global.ASP
                         Else
                             UploadFiles_list.LoadRowValues(UploadFiles_list.Recordset)
                         End If
-                        UploadFiles.RowType = 1
+                        UploadFiles.RowType = EW_ROWTYPE_VIEW
                         ' The mouse and click handlers are attached after ResetAttrs. If they were
                         ' set before it, they would be wiped.
                         ew_SetAttr(UploadFiles.RowAttrs, New String(,) {{"onmouseover", "ew_MouseOver(event, this);"}, {"onmouseout", "ew_MouseOut(event, this);"}, {"onclick", "ew_Click(event, this);"}})

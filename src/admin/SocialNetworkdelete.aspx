@@ -55,7 +55,7 @@ Do While SocialNetwork_delete.Recordset.Read()
 
 	' Set row properties
 	SocialNetwork.ResetAttrs()
-	SocialNetwork.RowType = 1 ' View
+	SocialNetwork.RowType = EW_ROWTYPE_VIEW ' View
 
 	' Get the field contents
 	SocialNetwork_delete.LoadRowValues(SocialNetwork_delete.Recordset)
