@@ -100,7 +100,7 @@ Partial Public Class UploadFileslist
 
         Public Property Message() As String
             Get
-                Return CStr(ew_Session("Travel_System_Centralized_Message"))
+                Return ew_Session("Travel_System_Centralized_Message")
             End Get
             Set(ByVal v As String)
                 ' The current session text is read so that ew_AddMessage can combine the new value
@@ -113,7 +113,7 @@ Partial Public Class UploadFileslist
 
         Public Property FailureMessage() As String
             Get
-                Return CStr(ew_Session("Travel_System_Centralized_Failure_Message"))
+                Return ew_Session("Travel_System_Centralized_Failure_Message")
             End Get
             Set(ByVal v As String)
                 Dim sMsg As String = Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
@@ -124,7 +124,7 @@ Partial Public Class UploadFileslist
 
         Public Property SuccessMessage() As String
             Get
-                Return CStr(ew_Session("Travel_System_Centralized_Success_Message"))
+                Return ew_Session("Travel_System_Centralized_Success_Message")
             End Get
             Set(ByVal v As String)
                 Dim sMsg As String = Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
@@ -426,7 +426,7 @@ Partial Public Class UploadFileslist
             ' when the header is written.
             gsExport = UploadFiles.Export ' Get export parameter, used in header
             gsExportFile = UploadFiles.TableVar ' Get export file, used in header
-            Dim sCharset As String = CStr(IIf(ew_NotEmpty("utf-8"), ";charset=utf-8", "")) ' Charset used in header
+            Dim sCharset As String = IIf(ew_NotEmpty("utf-8"), ";charset=utf-8", "") ' Charset used in header
 
             ' Get grid add count
             Dim nGridAddCnt As Integer = ew_ConvertToInt(ew_Get("gridaddcnt"))

@@ -72,7 +72,7 @@ Namespace Global.ASP
             __w.Write(Language.Phrase("Add"))
             __w.Write("&nbsp;")
             __w.Write(Language.Phrase("TblTypeTABLE"))
-            __w.Write(CType(ClientContact, AspNetMaker9_Travel_System_Centralized.cTable).TableCaption)
+            __w.Write(ClientContact.TableCaption)
             __w.Write("</p>" & vbCrLf & "<p class=""aspnetmaker""><a href=""")
             __w.Write(ClientContact.ReturnUrl)
             __w.Write(""">")
@@ -85,7 +85,7 @@ Namespace Global.ASP
             ' client-side check.
             If ClientContact.RegisteredFromApplicationID.Visible Then
                 __w.Write(vbCrLf & vbTab & "<tr id=""r_RegisteredFromApplicationID""")
-                __w.Write(CType(ClientContact, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                __w.Write(ClientContact.RowAttributes)
                 __w.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 __w.Write(ClientContact.RegisteredFromApplicationID.FldCaption)
                 __w.Write(Language.Phrase("FieldRequiredIndicator"))
@@ -127,7 +127,7 @@ Namespace Global.ASP
             End If
             If ClientContact.ClientID.Visible Then
                 __w.Write(vbCrLf & vbTab & "<tr id=""r_ClientID""")
-                __w.Write(CType(ClientContact, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                __w.Write(ClientContact.RowAttributes)
                 __w.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 __w.Write(ClientContact.ClientID.FldCaption)
                 __w.Write(Language.Phrase("FieldRequiredIndicator"))
@@ -162,7 +162,7 @@ Namespace Global.ASP
             End If
             If ClientContact.ClientContactTypeID.Visible Then
                 __w.Write(vbCrLf & vbTab & "<tr id=""r_ClientContactTypeID""")
-                __w.Write(CType(ClientContact, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                __w.Write(ClientContact.RowAttributes)
                 __w.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 __w.Write(ClientContact.ClientContactTypeID.FldCaption)
                 __w.Write(Language.Phrase("FieldRequiredIndicator"))
@@ -197,7 +197,7 @@ Namespace Global.ASP
             End If
             If ClientContact.Contact.Visible Then
                 __w.Write(vbCrLf & vbTab & "<tr id=""r_Contact""")
-                __w.Write(CType(ClientContact, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                __w.Write(ClientContact.RowAttributes)
                 __w.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 __w.Write(ClientContact.Contact.FldCaption)
                 __w.Write(Language.Phrase("FieldRequiredIndicator"))
@@ -214,7 +214,7 @@ Namespace Global.ASP
             End If
             If ClientContact.IsActive.Visible Then
                 __w.Write(vbCrLf & vbTab & "<tr id=""r_IsActive""")
-                __w.Write(CType(ClientContact, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                __w.Write(ClientContact.RowAttributes)
                 __w.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 __w.Write(ClientContact.IsActive.FldCaption)
                 __w.Write("</td>" & vbCrLf & vbTab & vbTab & "<td")
@@ -237,7 +237,7 @@ Namespace Global.ASP
             End If
             If ClientContact.Sort.Visible Then
                 __w.Write(vbCrLf & vbTab & "<tr id=""r_Sort""")
-                __w.Write(CType(ClientContact, AspNetMaker9_Travel_System_Centralized.cTable).RowAttributes)
+                __w.Write(ClientContact.RowAttributes)
                 __w.Write(">" & vbCrLf & vbTab & vbTab & "<td class=""ewTableHeader"">")
                 __w.Write(ClientContact.Sort.FldCaption)
                 __w.Write("</td>" & vbCrLf & vbTab & vbTab & "<td")
