@@ -6,16 +6,16 @@ Namespace Global.ASP
     Public Class _login
         Inherits Global.ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED._login
 
-        Private Shared initialized As Boolean
+        Private Shared __initialized As Boolean
 
-        Private Shared stringResource As Object
+        Private Shared __stringResource As Object
 
-        Private Shared fileDependencies As Object
+        Private Shared __fileDependencies As Object
 
         Public Sub New()
             AppRelativeVirtualPath = "~/admin/login.aspx"
-            If Not initialized Then
-                stringResource = ReadStringResource()
+            If Not __initialized Then
+                __stringResource = ReadStringResource()
                 Dim dependencies(5) As String
                 dependencies(0) = "~/admin/login.aspx"
                 dependencies(1) = "~/admin/ewmenu.ascx"
@@ -23,8 +23,8 @@ Namespace Global.ASP
                 dependencies(3) = "~/admin/masterpage.master"
                 dependencies(4) = "~/admin/masterpage.master.vb"
                 dependencies(5) = "~/admin/login.aspx.vb"
-                fileDependencies = GetWrappedFileDependencies(dependencies)
-                initialized = True
+                __fileDependencies = GetWrappedFileDependencies(dependencies)
+                __initialized = True
             End If
             Server.ScriptTimeout = 30000000
         End Sub
@@ -77,9 +77,9 @@ Namespace Global.ASP
 
         Protected Overrides Sub FrameworkInitialize()
             MyBase.FrameworkInitialize()
-            SetStringResourcePointer(stringResource, 0)
+            SetStringResourcePointer(__stringResource, 0)
             BuildControlTree(Me)
-            AddWrappedFileDependencies(fileDependencies)
+            AddWrappedFileDependencies(__fileDependencies)
         End Sub
 
         Public Overrides Function GetTypeHashCode() As Integer
