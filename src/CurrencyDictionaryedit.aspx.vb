@@ -68,9 +68,9 @@ Partial Public Class CurrencyDictionaryedit
                 ' Convert.ToString turns a missing session entry into "", and the setter merges
                 ' the new text into the stored one through ew_AddMessage rather than replacing it.
                 ' Only ShowMessage clears the key by writing it directly.
-                Dim tmp As String = Convert.ToString(ew_Session("Travel_System_Centralized_Message"))
-                ew_AddMessage(tmp, Value)
-                ew_Session("Travel_System_Centralized_Message") = tmp
+                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Message"))
+                ew_AddMessage(sMessage, Value)
+                ew_Session("Travel_System_Centralized_Message") = sMessage
             End Set
         End Property
 
@@ -79,9 +79,9 @@ Partial Public Class CurrencyDictionaryedit
                 Return ew_Session("Travel_System_Centralized_Failure_Message")
             End Get
             Set(ByVal Value As String)
-                Dim tmp As String = Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
-                ew_AddMessage(tmp, Value)
-                ew_Session("Travel_System_Centralized_Failure_Message") = tmp
+                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Failure_Message"))
+                ew_AddMessage(sMessage, Value)
+                ew_Session("Travel_System_Centralized_Failure_Message") = sMessage
             End Set
         End Property
 
@@ -90,9 +90,9 @@ Partial Public Class CurrencyDictionaryedit
                 Return ew_Session("Travel_System_Centralized_Success_Message")
             End Get
             Set(ByVal Value As String)
-                Dim tmp As String = Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
-                ew_AddMessage(tmp, Value)
-                ew_Session("Travel_System_Centralized_Success_Message") = tmp
+                Dim sMessage As String = Convert.ToString(ew_Session("Travel_System_Centralized_Success_Message"))
+                ew_AddMessage(sMessage, Value)
+                ew_Session("Travel_System_Centralized_Success_Message") = sMessage
             End Set
         End Property
 
@@ -123,11 +123,11 @@ Partial Public Class CurrencyDictionaryedit
 
         Public ReadOnly Property PageUrl() As String
             Get
-                Dim str As String = ew_CurrentPage() & "?"
+                Dim sUrl As String = ew_CurrentPage() & "?"
                 ' The token added here is the "t" value IsPageRequest compares against the table
                 ' variable.
-                If CurrencyDictionary.UseTokenInUrl Then str += "t=" & CurrencyDictionary.TableVar & "&" ' Add page token
-                Return str
+                If CurrencyDictionary.UseTokenInUrl Then sUrl += "t=" & CurrencyDictionary.TableVar & "&" ' Add page token
+                Return sUrl
             End Get
         End Property
 
@@ -154,16 +154,16 @@ Partial Public Class CurrencyDictionaryedit
         '
         Public Function IsPageRequest() As Boolean
             If Me.CurrencyDictionary.UseTokenInUrl Then
-                Dim IsPost As Boolean = False
+                Dim bValidRequest As Boolean = False
                 If Me.ObjForm IsNot Nothing Then
                     ' When both are present, a "t" value in the query string overrides the one in
                     ' the posted form. With the token off, every request counts as a page request.
-                    IsPost = (CurrencyDictionary.TableVar = Me.ObjForm.GetValue("t"))
+                    bValidRequest = (CurrencyDictionary.TableVar = Me.ObjForm.GetValue("t"))
                 End If
                 If ew_Get("t") <> "" Then
-                    IsPost = (CurrencyDictionary.TableVar = ew_Get("t"))
+                    bValidRequest = (CurrencyDictionary.TableVar = ew_Get("t"))
                 End If
-                Return IsPost
+                Return bValidRequest
             Else
                 Return True
             End If

@@ -99,7 +99,7 @@ Public Class SocialNetworkdelete
 
         ' Show Message
         Public Sub ShowMessage()
-            Dim sHeader As String
+            Dim sErrorMessage As String
 
             ' Message
             Dim sMessage As String = Message
@@ -121,10 +121,10 @@ Public Class SocialNetworkdelete
             End If
 
             ' Failure message
-            sHeader = FailureMessage
-            Message_Showing(sHeader, "failure")
-            If ew_NotEmpty(sHeader) Then
-                ew_Write("<p class=""ewErrorMessage"">" & sHeader & "</p>")
+            sErrorMessage = FailureMessage
+            Message_Showing(sErrorMessage, "failure")
+            If ew_NotEmpty(sErrorMessage) Then
+                ew_Write("<p class=""ewErrorMessage"">" & sErrorMessage & "</p>")
                 ew_Session("Travel_System_Centralized_Failure_Message") = "" ' Clear message in Session
             End If
         End Sub

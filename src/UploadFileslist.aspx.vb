@@ -38,8 +38,7 @@ Partial Public Class UploadFileslist
 
         Dim RsWrk As ArrayList
         ''' <summary>
-        ''' RenderRow reuses these fields for its lookups. LoadRecordset declares its own local
-        ''' drWrk, which hides this field there.
+        ''' RenderRow reuses these fields for its lookups.
         ''' </summary>
         Dim drWrk As System.Data.Common.DbDataReader
         Dim sSqlWrk As String
@@ -93,7 +92,7 @@ Partial Public Class UploadFileslist
         Public ExportOptions As cListOptions
         Public MultiSelectKey As String
         Public RestoreSearch As Boolean
-        Public x__Priv As Integer
+        Public Priv As Integer
         Public Recordset As System.Data.SqlClient.SqlDataReader
         Public OldRecordset As System.Data.SqlClient.SqlDataReader
         Public Pager As Object
@@ -784,21 +783,21 @@ Partial Public Class UploadFileslist
             End Try
 
             ' Load recordset
-            Dim drWrk As System.Data.SqlClient.SqlDataReader = Me.Conn.GetDataReader(sSql)
+            Dim rs As System.Data.SqlClient.SqlDataReader = Me.Conn.GetDataReader(sSql)
 
             ' Get total records by looping recordset
-            If (TotalRecs < 0 AndAlso drWrk IsNot Nothing AndAlso drWrk.HasRows) Then
+            If (TotalRecs < 0 AndAlso rs IsNot Nothing AndAlso rs.HasRows) Then
                 TotalRecs = 0
-                Do While drWrk.Read()
+                Do While rs.Read()
                     TotalRecs = TotalRecs + 1
                 Loop
-                drWrk.Close()
-                drWrk = Me.Conn.GetDataReader(sSql)
+                rs.Close()
+                rs = Me.Conn.GetDataReader(sSql)
             End If
 
             ' Call Recordset Selected event
-            UploadFiles.Recordset_Selected(drWrk)
-            Return drWrk
+            UploadFiles.Recordset_Selected(rs)
+            Return rs
         End Function
 
         '
