@@ -375,8 +375,7 @@ Partial Public Class CurrencyDictionaryedit
 
                         ' After a successful save the user returns to the page recorded in
                         ' ReturnUrl.
-                        Dim sReturnUrl As String = CurrencyDictionary.ReturnUrl
-                        Page_Terminate(sReturnUrl) ' Return to caller
+                        Page_Terminate(CurrencyDictionary.ReturnUrl) ' Return to caller
                     Else
                         ' On a failed update the posted values are kept so the user does not lose
                         ' the edits.
@@ -789,8 +788,7 @@ Partial Public Class CurrencyDictionaryedit
                 dr.Close()
 
                 ' Call Row Updating event
-                Dim bUpdate As Boolean = CurrencyDictionary.Row_Updating(rsold, rsnew)
-                If bUpdate Then
+                If CurrencyDictionary.Row_Updating(rsold, rsnew) Then
                     Try
                         ' An empty rsnew counts as success without touching the database, so
                         ' Row_Updated still runs.

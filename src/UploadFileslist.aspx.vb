@@ -628,8 +628,7 @@ Partial Public Class UploadFileslist
 
                 ' Reset sort
                 If (ew_SameText(sCmd, "resetsort")) Then
-                    Dim sOrderBy As String = ""
-                    UploadFiles.SessionOrderBy = sOrderBy
+                    UploadFiles.SessionOrderBy = ""
                     UploadFiles.zUpload.Sort = ""
                     UploadFiles.Title.Sort = ""
                 End If

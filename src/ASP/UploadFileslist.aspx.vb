@@ -50,8 +50,6 @@ Namespace Global.ASP
                 __w.Write(vbCrLf & "UploadFiles_list.ValidateRequired = true; // uses JavaScript validation" & vbCrLf)
                 Me.WriteUTF8ResourceString(__w, 14246, 426, True)
             End If
-            If Not ew_Empty(UploadFiles.Export) AndAlso UploadFiles.Export = "print" Then
-            End If
             UploadFiles_list.Recordset = UploadFiles_list.LoadRecordset()
             ' StartRec starts at 1 and is changed only by SetUpStartRec below.
             UploadFiles_list.StartRec = 1
@@ -332,8 +330,7 @@ Namespace Global.ASP
                         ' the previous row do not carry over.
                         UploadFiles.ResetAttrs()
                         UploadFiles.CssClass = ""
-                        If UploadFiles.CurrentAction = "gridadd" Then
-                        Else
+                        If UploadFiles.CurrentAction <> "gridadd" Then
                             UploadFiles_list.LoadRowValues(UploadFiles_list.Recordset)
                         End If
                         UploadFiles.RowType = EW_ROWTYPE_VIEW
@@ -542,8 +539,6 @@ Namespace Global.ASP
                 End If
             End If
             __w.Write(vbCrLf & "</td></tr></table>" & vbCrLf)
-            If UploadFiles.Export = "" AndAlso UploadFiles.CurrentAction = "" Then
-            End If
             UploadFiles_list.ShowPageFooter()
             ' The startup script block is likewise written only when no export type is set.
             If ew_Empty(UploadFiles.Export) Then __w.Write(vbCrLf & "<script language=""JavaScript"" type=""text/javascript"">" & vbCrLf & "<!--" & vbCrLf & "// Write your table-specific startup script here" & vbCrLf & "// document.write(""page loaded"");" & vbCrLf & "//-->" & vbCrLf & "</script>" & vbCrLf)
