@@ -102,7 +102,7 @@ Public Class ClientContactadd
         End Property
 
         ' Show message
-        Overloads Sub ShowMessage()
+        Sub ShowMessage()
             Dim sMessage As String
             sMessage = Message
             Message_Showing(sMessage, "")
@@ -175,7 +175,7 @@ Public Class ClientContactadd
             End If
         End Function
 
-        Public Shadows ReadOnly Property AspNetPage() As ClientContactadd
+        Public ReadOnly Property AspNetPage() As ClientContactadd
             Get
                 Return m_ParentPage
             End Get
@@ -185,7 +185,7 @@ Public Class ClientContactadd
         ''' Table objects live on the parent page. They are shared with it and created there only
         ''' once.
         ''' </summary>
-        Public Shadows Property ClientContact() As cClientContact
+        Public Property ClientContact() As cClientContact
             Get
                 Return ParentPage.ClientContact
             End Get
@@ -194,7 +194,7 @@ Public Class ClientContactadd
             End Set
         End Property
 
-        Public Shadows Property Users() As cUsers
+        Public Property Users() As cUsers
             Get
                 Return ParentPage.Users
             End Get

@@ -226,7 +226,7 @@ Public Class CompanyRequestRegeisterview
         End Sub
 
         ' Page terminate
-        Public Overloads Sub Dispose() Implements IDisposable.Dispose
+        Public Sub Dispose() Implements IDisposable.Dispose
             Page_Terminate("")
         End Sub
 

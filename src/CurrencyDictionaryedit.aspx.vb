@@ -177,7 +177,7 @@ Partial Public Class CurrencyDictionaryedit
         End Property
 
         ' Table object (CurrencyDictionary)
-        Public Overloads Property CurrencyDictionary() As cCurrencyDictionary
+        Public Property CurrencyDictionary() As cCurrencyDictionary
             Get
                 ' The table objects live on the parent page, so this page class and the parent
                 ' page share one instance.
@@ -189,7 +189,7 @@ Partial Public Class CurrencyDictionaryedit
         End Property
 
         ' Table object (Users)
-        Public Overloads Property Users() As cUsers
+        Public Property Users() As cUsers
             Get
                 Return ParentPage.Users
             End Get

@@ -285,7 +285,7 @@ Public Class SocialNetworkdelete
         End Sub
 
         ' Page terminate
-        Public Overloads Sub Dispose() _
+        Public Sub Dispose() _
             Implements IDisposable.Dispose
             Page_Terminate("")
         End Sub
