@@ -1,4 +1,4 @@
-' Job: add a client contact (admin/ClientContactadd.aspx)
+' Add a client contact (admin/ClientContactadd.aspx)
 Public Class ClientContactAddTests
 
     ' New application, client and contact type rows named tag & "App"/"Client"/"Type"; their IDs

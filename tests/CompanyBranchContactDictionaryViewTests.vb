@@ -1,4 +1,4 @@
-' Job: view a company branch contact dictionary record (admin/CompanyBranchContactDictionaryview.aspx)
+' View a company branch contact dictionary record (admin/CompanyBranchContactDictionaryview.aspx)
 Public Class CompanyBranchContactDictionaryViewTests
 
     <Fact>

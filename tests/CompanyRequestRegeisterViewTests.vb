@@ -1,4 +1,4 @@
-' Job: view a company registration request (admin/CompanyRequestRegeisterview.aspx)
+' View a company registration request (admin/CompanyRequestRegeisterview.aspx)
 Public Class CompanyRequestRegeisterViewTests
 
     <Fact>

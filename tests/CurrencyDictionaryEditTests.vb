@@ -1,7 +1,7 @@
 Imports System.Web
 Imports System.Text.RegularExpressions
 
-' Job: edit a currency dictionary record (admin/CurrencyDictionaryedit.aspx)
+' Edit a currency dictionary record (admin/CurrencyDictionaryedit.aspx)
 Public Class CurrencyDictionaryEditTests
 
     ' A new row named tag; its DictionaryID

@@ -63,7 +63,7 @@ Public Class FrameworkTests
         p.Conn.Dispose()
     End Sub
 
-    ' Issue 3: the site's cConnection through the stand-in
+    ' The site's cConnection through the stand-in
     <Fact>
     Public Sub ConnectionReadsWritesAndRollsBackThroughTheStandIn()
         Dim name As String = "fw" & Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Net
 Imports ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.AspNetMaker9_Travel_System_Centralized
 
-' Job: log in (admin/login.aspx), and the cookies it leaves for the next session
+' Log in (admin/login.aspx), and the cookies it leaves for the next session
 Public Class LoginTests
 
     ' A user of level 1 (may list upload files), unique to this test

@@ -5,7 +5,7 @@ Imports System.Reflection
 Imports System.Web
 Imports ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.AspNetMaker9_Travel_System_Centralized
 
-' Job: delete social network records (admin/SocialNetworkdelete.aspx)
+' Delete social network records (admin/SocialNetworkdelete.aspx)
 Public Class SocialNetworkDeleteTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.Collections.Specialized
 Imports T = ASPNETMAKER9TRAVEL_SYSTEM_CENTRALIZED.AspNetMaker9_Travel_System_Centralized
 
-' Rules of the table, field and pager classes (issue 5), called in-process
+' Rules of the table, field and pager classes, called in-process
 Public Class TableTests
 
     ' "current/count from-to first,prev,next,last starts (+ enabled)"

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-' Job: list upload files (admin/UploadFileslist.aspx). The UploadFiles table belongs to these tests.
+' List upload files (admin/UploadFileslist.aspx). The UploadFiles table belongs to these tests.
 Public Class UploadFilesListTests
     Const Page As String = "UploadFileslist.aspx"
 
